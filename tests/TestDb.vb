@@ -1,5 +1,4 @@
 Imports System.Data.Odbc
-Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -27,6 +26,18 @@ Public Class TestDb
             mCmd.ExecuteNonQuery()
         End Using
     End Sub
+
+    ''' <summary>Inserts each row, given as its values, into the table named with its columns.</summary>
+    Public Shared Sub Seed(ByVal m_table As String, ParamArray m_rows As Object()())
+        For Each mRow In m_rows
+            Exec("insert into " & m_table & " values (" & String.Join(",", mRow.Select(Function(x) "?")) & ")", mRow)
+        Next
+    End Sub
+
+    ''' <summary>One column of a table, as text.</summary>
+    Public Shared Function Col(ByVal m_table As DataTable, ByVal m_column As String) As String()
+        Return m_table.Rows.Cast(Of DataRow).Select(Function(r) r(m_column).ToString()).ToArray()
+    End Function
 
     Public Shared Sub Clean()
         For Each mTable In Tables
