@@ -3,7 +3,7 @@ Public Class DBFunctionsTests
 
     <Fact>
     Public Sub GetdataAndGetitemReadSeededRows()
-        Exec("insert into adcompany (compid, compcode, compname) values (?, ?, ?)", Nothing, "C1", "Acme")
+        Seed("adcompany (compid, compcode, compname)", {Nothing, "C1", "Acme"})
         Dim mTable = getdata("ODBC", ConnStr, "select compname from adcompany where compcode='C1'")
         Assert.Equal("Acme", mTable.Rows(0).Item("compname"))
         Assert.Equal("Acme", getitem("ODBC", ConnStr, "select compname from adcompany"))

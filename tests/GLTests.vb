@@ -11,7 +11,7 @@ Public Class GLTests
             Seed(mTable & " (vochtype, vochno, brancode)", {"J'V", "261200041", 1}, {"J'V", "270100099", 1},
                  {"J'V", "261200500", 2}, {"PV", "261200600", 1})
         Next
-        For Each mCheck As Func(Of Object, Object, Object, String) In New Func(Of Object, Object, Object, String)() {AddressOf ChckDMVno, AddressOf ChckGLVno}
+        For Each mCheck In New Func(Of Object, Object, Object, String)() {AddressOf ChckDMVno, AddressOf ChckGLVno}
             Assert.Equal("261200042", mCheck(#12/15/2026#, "J'V", 1))
             Assert.Equal("270100100", mCheck(#1/2/2027#, "J'V", "1"))
             Assert.Equal("261100001", mCheck(#11/30/2026#, "J'V", 1))
