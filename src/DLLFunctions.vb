@@ -16,7 +16,7 @@ Module DLLFunctions
         Mparm1 = ""
         compname = ""
         Dim dt1 As DateTime
-        DLLExist = True
+        DLLExist = False
         sDLLName = m_dllname
         Dim wasm As Assembly
         Dim instance As Type
@@ -32,7 +32,7 @@ Module DLLFunctions
         If DLLExist Then
             dllfile = sComponentPath & "\" & sDLLName & ".dll"
             dt1 = System.IO.File.GetLastWriteTime(sComponentPath & "\" & sDLLName & ".dll")
-            m_strpass = m_strpass & "<RELDTTM>" & Format(dt1, "yyyyMMddhhmm") & "</RELDTTM>"
+            m_strpass = m_strpass & "<RELDTTM>" & Format(dt1, "yyyyMMddHHmm") & "</RELDTTM>"
             ' The DLL is loaded from its bytes in memory rather than from the file path.
             bytesAssembDLL = System.IO.File.ReadAllBytes(dllfile)
             wasm = Assembly.Load(bytesAssembDLL)

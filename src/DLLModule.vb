@@ -124,11 +124,11 @@ Module DLLModule
         sUserTag = Replace(sUserTag, ",", "")
         sUserTag = Trim(sUserTag)
         sDtFormat = "dd/MM/yyyy" : sDtFormatMMM = "dd/MMM/yyyy"
-        sDtFmtSaveTm = "yyyy/MM/dd hh:mm" : sTimeFmt = "hh:mm" : sDtFmtSave = "yyyy/MM/dd"
+        sDtFmtSaveTm = "yyyy/MM/dd HH:mm" : sTimeFmt = "HH:mm" : sDtFmtSave = "yyyy/MM/dd"
         sDtMask = "##/##/####" : sDtEmpty = "__/__/____" : sDtBlank = "  /  /    "
         sDtQuery = "yyyy/MM/dd" : sDtString = "YYYYMMDD"
         sDTDefaultFMT = "dd/MMM/yyyy" : sdtqueryiso = "yyyyMMdd"
-        sSuperUserid = "TALMETIA" : sSuperUserpwd = "SUPERUSER_PASSWORD"
+        sSuperUserid = ConfigurationManager.AppSettings("SuperUserId") & "" : sSuperUserpwd = ConfigurationManager.AppSettings("SuperUserPwd") & ""
         mdatefm = Now : mdateto = Now : mcalcdate = Now : sTodayDate = Now
         sStartupPath = Trim(My.Computer.FileSystem.CurrentDirectory)
         InitComp()

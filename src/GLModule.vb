@@ -118,7 +118,7 @@ Module GLModule
 
         'opening balance
         mQuery = mQuery & "select sum(isnull(a.openamnt,0)) as closamnt "
-        mQuery = mQuery & "from glaccts a "
+        mQuery = mQuery & "from glaccts" & sYearTag & " a "
         mQuery = mQuery & "where (a.iscancel is null or a.iscancel<=0) and a.brancode in(" & MBranList & ") and a.acctcode='" & mGLCodeText & "' "
 
         ' UNION ALL keeps parts that have equal sums. UNION would merge them and undercount.

@@ -50,5 +50,10 @@ Public Class GLTests
         Assert.Equal(1115.0, GetGLBalance("1,'2'", "G1"))
         Assert.Equal(60.0, GetGLBalance("1", "G2"))
         Assert.Equal(0.0, GetGLBalance("1", "G3"))
+        Exec("drop table if exists glaccts26") : Exec("create table glaccts26 (like glaccts)")
+        Seed("glaccts26 (brancode, acctcode, openamnt, iscancel)", {1, "G1", 200, 0})
+        Para2Var(Params("<YTAG>26</YTAG>"))
+        Assert.Equal(215.0, GetGLBalance("1", "G1"))
+        Exec("drop table glaccts26")
     End Sub
 End Class

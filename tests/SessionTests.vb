@@ -46,6 +46,8 @@ Public Class SessionTests
         Para2Var(Params("<BID>1</BID>")) : InitSetup()
         Assert.Equal({"1", "0", "ITEMCODE"}, New String() {sStaxAlow, sQtyAlow, Inv_Itembase})
         Assert.Equal(My.Computer.FileSystem.CurrentDirectory & "\components", sComponentPath)
+        Assert.EndsWith("15:30", Format(#12/15/2026 3:30:00 PM#, sDtFmtSaveTm))
+        Assert.Equal({"", ""}, {sSuperUserid, sSuperUserpwd})
         Para2Var(Params("<BID>2</BID>")) : InitStup()
         Assert.Equal({"0", "1", "CENTER"}, New String() {sStaxAlow, sQtyAlow, Inv_Itembase})
         Para2Var(Params("<BID>9</BID>")) : InitStup()
