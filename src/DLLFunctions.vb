@@ -12,14 +12,13 @@ Module DLLFunctions
         sDLLErrMessage = "" : sDLLNoofErrors = 0
         ' This local flag hides the public DLLExist, so this call never changes the public flag.
         Dim DLLExist As Boolean = False
-        Dim dllfile, Mparm1, compname As String
-        Mparm1 = ""
-        compname = ""
-        Dim dt1 As DateTime
+        Dim dllfile, mResult As String
+        mResult = ""
+        Dim dllWriteTime As DateTime
         DLLExist = False
         sDLLName = m_dllname
-        Dim wasm As Assembly
-        Dim instance As Type
+        Dim dllAssembly As Assembly
+        Dim dllType As Type
         Dim obj As Object
         Dim bytesAssembDLL As Byte()
         If Len(Trim(sDLLName)) > 0 Then
@@ -31,17 +30,16 @@ Module DLLFunctions
         End If
         If DLLExist Then
             dllfile = sComponentPath & "\" & sDLLName & ".dll"
-            dt1 = System.IO.File.GetLastWriteTime(sComponentPath & "\" & sDLLName & ".dll")
-            m_strpass = m_strpass & "<RELDTTM>" & Format(dt1, "yyyyMMddHHmm") & "</RELDTTM>"
+            dllWriteTime = System.IO.File.GetLastWriteTime(sComponentPath & "\" & sDLLName & ".dll")
+            m_strpass = m_strpass & "<RELDTTM>" & Format(dllWriteTime, "yyyyMMddHHmm") & "</RELDTTM>"
             ' The DLL is loaded from its bytes in memory rather than from the file path.
             bytesAssembDLL = System.IO.File.ReadAllBytes(dllfile)
-            wasm = Assembly.Load(bytesAssembDLL)
+            dllAssembly = Assembly.Load(bytesAssembDLL)
             ' The type name is upper-cased, so a DLL named trips is looked up as TRIPS.MAINCLASS.
-            instance = wasm.GetType(UCase(sDLLName & ".MainClass"))
-            obj = Activator.CreateInstance(instance)
+            dllType = dllAssembly.GetType(UCase(sDLLName & ".MainClass"))
+            obj = Activator.CreateInstance(dllType)
             If m_type = "OBJECT" Then
-                Mparm1 = ""
-                Mparm1 = obj.callobject(m_strpass)
+                mResult = obj.callobject(m_strpass)
             Else
                 Dim DLLform As Object
                 DLLform = obj.callform(m_strpass)
@@ -51,6 +49,6 @@ Module DLLFunctions
                 DLLform = Nothing
             End If
         End If
-        Return Mparm1
+        Return mResult
     End Function
 End Module
