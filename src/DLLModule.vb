@@ -264,7 +264,6 @@ Module DLLModule
     Public Sub InitStup()
         Dim dttran As DataTable
         Inv_Itembase = "ITEMCODE"
-        Dim bval As Boolean
         sStaxAlow = 0
         sQtyAlow = 0
         sQtyCAlow = 0
@@ -272,11 +271,11 @@ Module DLLModule
         mQuery = "Select * from adsetup where brancode='" & sBranCode & "' "
         dttran = getdata(dsnCompType, dsnCompStr, mQuery)
         If dttran.Rows.Count > 0 Then
-            bval = IsDBNull(dttran.Rows(0).Item("StaxAlow")) : If bval Then Else sStaxAlow = Val(dttran.Rows(0).Item("StaxAlow"))
-            bval = IsDBNull(dttran.Rows(0).Item("QtyAlow")) : If bval Then Else sQtyAlow = Val(dttran.Rows(0).Item("QtyAlow"))
-            bval = IsDBNull(dttran.Rows(0).Item("QtyCAlow")) : If bval Then Else sQtyCAlow = Val(dttran.Rows(0).Item("QtyCAlow"))
-            bval = IsDBNull(dttran.Rows(0).Item("QtyPAlow")) : If bval Then Else sQtyPAlow = Val(dttran.Rows(0).Item("QtyPAlow"))
-            bval = IsDBNull(dttran.Rows(0).Item("Inv_Itembase")) : If bval Then Else Inv_Itembase = dttran.Rows(0).Item("Inv_Itembase")
+            If IsDBNull(dttran.Rows(0).Item("StaxAlow")) Then Else sStaxAlow = Val(dttran.Rows(0).Item("StaxAlow"))
+            If IsDBNull(dttran.Rows(0).Item("QtyAlow")) Then Else sQtyAlow = Val(dttran.Rows(0).Item("QtyAlow"))
+            If IsDBNull(dttran.Rows(0).Item("QtyCAlow")) Then Else sQtyCAlow = Val(dttran.Rows(0).Item("QtyCAlow"))
+            If IsDBNull(dttran.Rows(0).Item("QtyPAlow")) Then Else sQtyPAlow = Val(dttran.Rows(0).Item("QtyPAlow"))
+            If IsDBNull(dttran.Rows(0).Item("Inv_Itembase")) Then Else Inv_Itembase = dttran.Rows(0).Item("Inv_Itembase")
             ' A blank stored value falls back to ITEMCODE, the same as a missing row.
             If Len(Trim(Inv_Itembase)) <= 0 Then Inv_Itembase = "ITEMCODE"
         End If
