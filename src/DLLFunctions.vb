@@ -15,7 +15,6 @@ Module DLLFunctions
         Dim dllfile, mResult As String
         mResult = ""
         Dim dllWriteTime As DateTime
-        DLLExist = False
         sDLLName = m_dllname
         Dim dllAssembly As Assembly
         Dim dllType As Type
